@@ -93,4 +93,18 @@ Module modMiscVBDotNet
             Exit Function
         End Try
     End Function
+
+    ''' <summary>
+    ''' Splits psText on either delimiter. Index 0 only sets plCount to the number of entries; index n
+    ''' returns entry n trimmed, or "" for an empty entry or an index past the end.
+    ''' </summary>
+    Public Function fncParseUpCharacterDelimitedString(ByVal plIndex As Long, ByRef plCount As Long, ByVal psText As String, ByVal psDelimiter1 As String, ByVal psDelimiter2 As String) As String
+        Dim sEntries() As String = Split(Replace(psText, psDelimiter2, psDelimiter1), psDelimiter1)
+
+        plCount = sEntries.Length
+        If plIndex < 1 Or plIndex > sEntries.Length Then
+            Return ""
+        End If
+        Return Trim(sEntries(CInt(plIndex) - 1))
+    End Function
 End Module

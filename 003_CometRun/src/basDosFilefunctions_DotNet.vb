@@ -405,4 +405,25 @@ Public Function fncCleanUpFilename(ByVal psDirtyString As String) As String
 End Function
 
 
+''***********************************************************************************************
+''* fncDosFileCopy
+''*
+''* Copies a file over any file of the same name at the destination. With pfVerify set, the copy
+''* must also have the source's size, like the DOS copy /V switch.
+''***********************************************************************************************
+Public Function fncDosFileCopy(ByVal psSourceDPFE As String, ByVal psDestinationDPFE As String, ByVal pfVerify As Boolean) As String
+    Try
+        File.Copy(psSourceDPFE, psDestinationDPFE, True)
+        If pfVerify Then
+            If New FileInfo(psDestinationDPFE).Length <> New FileInfo(psSourceDPFE).Length Then
+                Return "The copy of " & psSourceDPFE & " to " & psDestinationDPFE & " is not complete"
+            End If
+        End If
+        Return "** SUCCESS **"
+    Catch ex As Exception
+        Return ex.Message
+    End Try
+End Function
+
+
 End Module

@@ -135,7 +135,7 @@ Module basMain
         'If the all-user settings file is missing, create it from the default launcher settings file
         If fncDoesFileExist(lsDPFEOfNonDefaultSettingsFile) <> SUCCESS Then
             If fncDoesFileExist(lsShortINIFile) = SUCCESS Then
-                Result = DosFileFunctions.fncDosFileCopy(lsShortINIFile, lsDPFEOfNonDefaultSettingsFile, True)
+                Result = basDosFilefunctions_DotNet.fncDosFileCopy(lsShortINIFile, lsDPFEOfNonDefaultSettingsFile, True)
                 If Result <> SUCCESS Then
                     lfIsMultiCopyLaunch = False
                 End If
@@ -693,7 +693,7 @@ ERR_HANDLER:
                 Exit Sub
             End If
             '***********execute the copy
-            lsFileCopyResult = DosFileFunctions.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
+            lsFileCopyResult = basDosFilefunctions_DotNet.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
         End If
         '2010-03-13 End copy
         '********************************************************************************************
@@ -710,7 +710,7 @@ ERR_HANDLER:
                 If fncDoesFileExist(lsSourceDPFE) = SUCCESS Then 'source file exists
 
                     '***********execute the copy
-                    lsFileCopyResult = DosFileFunctions.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
+                    lsFileCopyResult = basDosFilefunctions_DotNet.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
 
                 Else
                     subAppendToLog("Comet can't load because the file " & lsSourceDPFE & " is not available to copy to " & lsDestinationDPFE)
@@ -736,7 +736,7 @@ ERR_HANDLER:
             If fncDoesFileExist(lsSourceDPFE) = SUCCESS Then 'source file exists
 
                 '***********execute the copy
-                lsFileCopyResult = DosFileFunctions.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
+                lsFileCopyResult = basDosFilefunctions_DotNet.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
             Else
                 subAppendToLog("Comet can't load because the file " & lsSourceDPFE & " is not available to copy to " & lsDestinationDPFE)
                 gfStopLoadCondition = True
@@ -1250,7 +1250,7 @@ ERR_HANDLER:
             If fncDoesFileExist(lsSourceDPFE) = SUCCESS Then 'source file exists
 
                 '***********execute the copy
-                lsFileCopyResult = DosFileFunctions.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
+                lsFileCopyResult = basDosFilefunctions_DotNet.fncDosFileCopy(lsSourceDPFE, lsDestinationDPFE, False)
             Else
                 subAppendToLog("Comet can't load because the file " & lsSourceDPFE & " is not available to copy to " & lsDestinationDPFE)
 
@@ -1349,7 +1349,7 @@ ERR_HANDLER:
             subAppendToLog("The update file is the same as the frontend file.:" + msCometFinalClientFrontendDPFE)
             'In case this Sub is used for cases outside of the working normal app configurations, handle this gracefully
         Else
-            lsFileCopyResult = DosFileFunctions.fncDosFileCopy(lsSourceCometFrontendDocumentDPFE, msCometFinalClientFrontendDPFE, False)
+            lsFileCopyResult = basDosFilefunctions_DotNet.fncDosFileCopy(lsSourceCometFrontendDocumentDPFE, msCometFinalClientFrontendDPFE, False)
             If lsFileCopyResult <> SUCCESS Then
                 subAppendToLog("Comet could not copy " & lsSourceCometFrontendDocumentDPFE & " to " & msCometFinalClientFrontendDPFE & " because Comet was open when you tried to update, or " & lsFileCopyResult)
                 subAppendToLog("If you are an advanced user, you may be able to fix the problem by clicking on the Settings button, then checking the setting 'CometPath=', which should point to the server root Comet folder.")
@@ -1364,6 +1364,32 @@ ERR_HANDLER:
         Resume EXIT_SUB
     End Sub
 
+
+    ''' <summary>
+    ''' Deletes the timestamped frontend copies (zComet*.accde) and their lock files that multi-copy
+    ''' launches leave in psFolderDP_BS, once their last write is more than plDaysToKeep days old. A
+    ''' file that can't be deleted, such as one still open in Access, is left and named in the result.
+    ''' </summary>
+    Public Function fncDeleteOldFrontendFiles(ByVal psFolderDP_BS As String, ByVal plDaysToKeep As Long) As String
+        Dim lsNotDeleted As String = ""
+        Dim ldtOldest As Date = Now.AddDays(-plDaysToKeep)
+
+        For Each lsPattern As String In New String() {"zComet*.accde", "zComet*.laccdb"}
+            For Each lsFileDPFE As String In Directory.GetFiles(psFolderDP_BS, lsPattern)
+                If File.GetLastWriteTime(lsFileDPFE) < ldtOldest Then
+                    Try
+                        File.Delete(lsFileDPFE)
+                    Catch ex As Exception
+                        lsNotDeleted = lsNotDeleted & " " & lsFileDPFE
+                    End Try
+                End If
+            Next
+        Next
+        If lsNotDeleted <> "" Then
+            Return "Could not delete old frontend files:" & lsNotDeleted
+        End If
+        Return SUCCESS
+    End Function
 
     ''' <summary>
     ''' The newest message goes first in the splash text box, while gsLogMessages keeps them oldest
