@@ -45,10 +45,10 @@ Public Function fncReturnParentDirBS(ByVal psDP_Or_psDPFE As String) As String
     '  have a directory return in place of the file here
     '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
     sWork = psDP_Or_psDPFE
-    ' With no backslash in the input this loop empties the string, and Left$ with length -1
-    ' raises, so the handler returns "". For example, "C:\Data\a.txt" gives "C:\Data\", and
-    ' "\\server" shrinks to "\\" and is then rebuilt as "\\server\".
-    Do While Right$(sWork, 1) <> "\"
+    ' With no backslash or slash in the input this loop empties the string, and Left$ with length -1
+    ' raises, so the handler returns "". For example, "C:\Data\a.txt" gives "C:\Data\", "/data/a.txt"
+    ' (a path as Mono gives it) gives "/data/", and "\\server" shrinks to "\\" and is then rebuilt as "\\server\".
+    Do While Right$(sWork, 1) <> "\" And Right$(sWork, 1) <> "/"
         sWork = Left$(sWork, Len(sWork) - 1)
     Loop
     '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
