@@ -127,8 +127,14 @@ Public Class BrowsePopup
 
         Try
             ' Opens the file with its associated application. A missing association or a launch
-            ' failure lands in the Catch.
-            Process.Start(txtDropAndDragHere.Text)
+            ' failure lands in the Catch. Mono opens no document itself (it stops before calling
+            ' the desktop's xdg-open), so on Unix xdg-open is started with the file, and reports a
+            ' missing association itself.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", """" & txtDropAndDragHere.Text & """")
+            Else
+                Process.Start(txtDropAndDragHere.Text)
+            End If
         Catch Ex As Exception
             Message = "Could not open file: " & Ex.Message
             MsgBox(Message, MsgBoxStyle.Exclamation, "File open Error")
