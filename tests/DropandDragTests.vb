@@ -24,16 +24,41 @@ Public Class DropandDragTests
         adProgram.ExecuteAssembly(sExe, Environment.GetCommandLineArgs().Skip(3).ToArray())
     End Sub
 
-    ''' <summary>Once the popup is idle: prints its labels and default browse folder, then closes it.</summary>
+    ''' <summary>
+    ''' Once the popup is idle: with "/Drop=file" among the arguments, raises the box's drag events
+    ''' with that file and prints the effect, the box and the X clipboard (read by xclip while the
+    ''' popup still owns it); else prints its labels and default browse folder. Then closes it.
+    ''' </summary>
     Public Shared Sub RegisterProbe()
+        Dim fDone As Boolean = False
         AddHandler Application.Idle,
             Sub()
-                If Application.OpenForms.Count = 0 Then Return
+                If fDone OrElse Application.OpenForms.Count = 0 Then Return
+                fDone = True
                 Dim frm As Form = Application.OpenForms(0)
-                Console.WriteLine(frm.Controls("lblVersion").Text)
-                Console.WriteLine(frm.Controls("lblCopyright").Text)
-                Dim tGlobals As Type = Reflection.Assembly.GetEntryAssembly().GetType("Drop_and_Drag_to_Clipboard.basGlobalVariables")
-                Console.WriteLine("Default=" & tGlobals.GetField("gsDefaultDPToOpenOnBrowse").GetValue(Nothing))
+                Dim sDrop As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Drop="))
+                If sDrop IsNot Nothing Then
+                    Dim txtBox As Control = frm.Controls("txtDropAndDragHere")
+                    Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, {sDrop.Substring(6)}), 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
+                    For Each sEvent As String In {"OnDragEnter", "OnDragDrop"}
+                        GetType(Control).GetMethod(sEvent, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(txtBox, {e})
+                    Next
+                    Console.WriteLine("Effect=" & e.Effect.ToString())
+                    Console.WriteLine("Box=" & txtBox.Text)
+                    Dim pXclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard -o") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                    Dim tOut = pXclip.StandardOutput.ReadToEndAsync()
+                    Dim dtEnd As Date = Now.AddSeconds(20)
+                    Do Until pXclip.HasExited OrElse Now > dtEnd
+                        Application.DoEvents()
+                        Threading.Thread.Sleep(20)
+                    Loop
+                    Console.WriteLine("Clipboard=" & tOut.Result)
+                Else
+                    Console.WriteLine(frm.Controls("lblVersion").Text)
+                    Console.WriteLine(frm.Controls("lblCopyright").Text)
+                    Dim tGlobals As Type = Reflection.Assembly.GetEntryAssembly().GetType("Drop_and_Drag_to_Clipboard.basGlobalVariables")
+                    Console.WriteLine("Default=" & tGlobals.GetField("gsDefaultDPToOpenOnBrowse").GetValue(Nothing))
+                End If
                 frm.Close()
             End Sub
     End Sub
@@ -46,6 +71,40 @@ Public Class DropandDragTests
         Dim sShown As String = TestRunner.RunChild("DropandDragTests.ProbeStart", """/DefaultPath=" & sDocuments & """", sFolder)
         TestRunner.CheckHas(sShown, "Release 1.0" & vbLf & "© Example Vendor 2001-2020" & vbLf)
         TestRunner.CheckHas(sShown, "Default=" & sDocuments & vbLf)
+    End Sub
+
+    ''' <summary>D2: a file dropped on the box gives Copy and puts its path in the box and on the X clipboard.</summary>
+    Public Shared Sub TestDropPutsPathOnClipboardAndInBox()
+        Dim sFolder As String = NewPopupFolder()
+        Dim sFile As String = Path.Combine(sFolder, "dropped file.txt")
+        File.WriteAllText(sFile, "x")
+
+        Dim sShown As String = TestRunner.RunChild("DropandDragTests.ProbeStart", """/Drop=" & sFile & """", sFolder)
+        TestRunner.CheckHas(sShown, "Effect=Copy" & vbLf)
+        TestRunner.CheckHas(sShown, "Box=" & sFile & vbLf)
+        TestRunner.CheckHas(sShown, "Clipboard=" & sFile & vbLf)
+    End Sub
+
+    ''' <summary>
+    ''' D1: /DefaultPath= of a missing folder falls back to CometPath= in Comet.ini, then in
+    ''' CometRun.ini, each only where its folder exists (kept with a backslash added); else none.
+    ''' </summary>
+    Public Shared Sub TestDefaultFolderFallsBackToCometIniThenCometRunIni()
+        Dim sFolder As String = NewPopupFolder()
+        Dim sFromComet As String = Directory.CreateDirectory(Path.Combine(sFolder, "fromComet")).FullName
+        Dim sFromRun As String = Directory.CreateDirectory(Path.Combine(sFolder, "fromRun")).FullName
+        Dim sMissing As String = """/DefaultPath=" & Path.Combine(sFolder, "missing") & """"
+        Dim WriteIni = Sub(sName As String, sCometPath As String) File.WriteAllText(Path.Combine(sFolder, sName), "[Comet]" & vbCrLf & "CometPath=" & sCometPath & vbCrLf)
+
+        WriteIni("Comet.ini", sFromComet)
+        WriteIni("CometRun.ini", sFromRun)
+        TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & sFromComet & "\" & vbLf)
+
+        WriteIni("Comet.ini", Path.Combine(sFolder, "gone"))
+        TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & sFromRun & "\" & vbLf)
+
+        WriteIni("CometRun.ini", Path.Combine(sFolder, "gone"))
+        TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & vbLf)
     End Sub
 
 End Class
