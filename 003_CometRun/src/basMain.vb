@@ -109,6 +109,7 @@ Module basMain
         ' itself for the first entry.
         subAppendToLog("Starting Main " + Format(Now(), "yyyy-MMM-dd HH:mm:ss"))
         gfStopLoadCondition = False
+        mfExitWithoutLaunch = False
         '6.02.04 get the name of the app without the extension
         msLoaderDPFE = System.Reflection.Assembly.GetExecutingAssembly().Location
         msCometClientRootDP_BS = Path.GetDirectoryName(msLoaderDPFE)
@@ -1336,6 +1337,7 @@ ERR_HANDLER:
             ' With no fallback file either, the stop flag is set and nothing is copied.
             If fncDoesFileExist(msCometServerRootDP_BS + "Update\" + lsCometFrontendOlderVersion) <> SUCCESS Then
                 gfStopLoadCondition = True
+                mfExitWithoutLaunch = True
                 Exit Sub
             End If
             lsSourceCometFrontendDocumentDPFE = msCometServerRootDP_BS + "Update\" + lsCometFrontendOlderVersion
