@@ -5,15 +5,6 @@ Imports System.Reflection
 ''' </summary>
 Public Class CometRunTests
 
-    ''' <summary>A new folder holding the built loader, with its own registry folders.</summary>
-    Public Shared Function NewLoaderFolder() As String
-        Dim sFolder As String = TestRunner.NewFolder()
-        For Each sFile As String In Directory.GetFiles(TestRunner.RepoPath("out/CometRun"))
-            File.Copy(sFile, Path.Combine(sFolder, Path.GetFileName(sFile)))
-        Next
-        Return sFolder
-    End Function
-
     ''' <summary>
     ''' Child: runs basMain.Main of the CometRun.exe in the current folder and prints what the splash
     ''' shows and the stop flag.
@@ -31,7 +22,7 @@ Public Class CometRunTests
 
     ''' <summary>C1, C5: in a folder with no settings file the splash stays open with the message.</summary>
     Public Shared Sub TestNoSettingsFileStaysOpenWithMessage()
-        Dim sFolder As String = NewLoaderFolder()
+        Dim sFolder As String = TestRunner.NewFolderWithBuildOf("CometRun")
         File.Delete(Path.Combine(sFolder, "CometRun.ini"))
         Dim p As Process = TestRunner.StartProgram(Path.Combine(sFolder, "CometRun.exe"), "", sFolder, "HOME", sFolder, "MONO_REGISTRY_PATH", Path.Combine(sFolder, "registry"))
         Try
@@ -55,7 +46,7 @@ Public Class CometRunTests
     ''' Access stand-in in access/ is registered in registry/, the Notepad stand-in is in bin/.
     ''' </summary>
     Private Shared Function NewSite(ParamArray psSettings() As String) As String
-        Dim sFolder As String = NewLoaderFolder()
+        Dim sFolder As String = TestRunner.NewFolderWithBuildOf("CometRun")
         Dim sUpdate As String = Directory.CreateDirectory(Path.Combine(sFolder, "server/Update")).FullName
         File.WriteAllText(Path.Combine(sUpdate, "Comet16.accde"), "frontend v1")
         SetServerDate(sFolder, "2024-01-01 10:00")

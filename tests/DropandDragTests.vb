@@ -4,15 +4,6 @@
 ''' </summary>
 Public Class DropandDragTests
 
-    ''' <summary>A new folder holding the built popup.</summary>
-    Public Shared Function NewPopupFolder() As String
-        Dim sFolder As String = TestRunner.NewFolder()
-        For Each sFile As String In Directory.GetFiles(TestRunner.RepoPath("out/DropandDragtoClipboard"))
-            File.Copy(sFile, Path.Combine(sFolder, Path.GetFileName(sFile)))
-        Next
-        Return sFolder
-    End Function
-
     ''' <summary>
     ''' Child: starts the DropandDragtoClipboard.exe of the current folder with this process's
     ''' arguments, in an application domain of its own, so that it is the entry assembly.
@@ -65,7 +56,7 @@ Public Class DropandDragTests
 
     ''' <summary>D1: the window shows its release and copyright and takes /DefaultPath= of a folder that exists.</summary>
     Public Shared Sub TestStartShowsReleaseAndTakesDefaultPath()
-        Dim sFolder As String = NewPopupFolder()
+        Dim sFolder As String = TestRunner.NewFolderWithBuildOf("DropandDragtoClipboard")
         Dim sDocuments As String = Directory.CreateDirectory(Path.Combine(sFolder, "documents")).FullName
 
         Dim sShown As String = TestRunner.RunChild("DropandDragTests.ProbeStart", """/DefaultPath=" & sDocuments & """", sFolder)
@@ -75,7 +66,7 @@ Public Class DropandDragTests
 
     ''' <summary>D2: a file dropped on the box gives Copy and puts its path in the box and on the X clipboard.</summary>
     Public Shared Sub TestDropPutsPathOnClipboardAndInBox()
-        Dim sFolder As String = NewPopupFolder()
+        Dim sFolder As String = TestRunner.NewFolderWithBuildOf("DropandDragtoClipboard")
         Dim sFile As String = Path.Combine(sFolder, "dropped file.txt")
         File.WriteAllText(sFile, "x")
 
@@ -90,7 +81,7 @@ Public Class DropandDragTests
     ''' CometRun.ini, each only where its folder exists (kept with a backslash added); else none.
     ''' </summary>
     Public Shared Sub TestDefaultFolderFallsBackToCometIniThenCometRunIni()
-        Dim sFolder As String = NewPopupFolder()
+        Dim sFolder As String = TestRunner.NewFolderWithBuildOf("DropandDragtoClipboard")
         Dim sFromComet As String = Directory.CreateDirectory(Path.Combine(sFolder, "fromComet")).FullName
         Dim sFromRun As String = Directory.CreateDirectory(Path.Combine(sFolder, "fromRun")).FullName
         Dim sMissing As String = """/DefaultPath=" & Path.Combine(sFolder, "missing") & """"

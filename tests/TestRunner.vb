@@ -58,6 +58,15 @@ Public Class TestRunner
         Return sFolder
     End Function
 
+    ''' <summary>A new folder holding a copy of what the build put in out/psProject.</summary>
+    Public Shared Function NewFolderWithBuildOf(psProject As String) As String
+        Dim sFolder As String = NewFolder()
+        For Each sFile As String In Directory.GetFiles(RepoPath("out/" & psProject))
+            File.Copy(sFile, Path.Combine(sFolder, Path.GetFileName(sFile)))
+        Next
+        Return sFolder
+    End Function
+
     ''' <summary>
     ''' Starts a managed program under Mono with MONO_IOMAP=all, as the README's start commands do.
     ''' Each pair of psEnvironment is a variable name and its value.
