@@ -54,9 +54,9 @@ Module basGlobalVariables
                     'use the folder only if it exists
                     If Not fncNullOrZLSOrEmpty(gsCometFilesRootPathBS) Then
                         ' Normalised before the existence check, so the stored root always ends in
-                        ' a backslash.
-                        If Right(gsCometFilesRootPathBS, 1) <> "\" Then
-                            gsCometFilesRootPathBS &= "\"
+                        ' the platform's separator.
+                        If Right(gsCometFilesRootPathBS, 1) <> Path.DirectorySeparatorChar Then
+                            gsCometFilesRootPathBS &= Path.DirectorySeparatorChar
                         End If
                         If fncDoesFolderExist(gsCometFilesRootPathBS) = SUCCESS Then
                             gsDefaultDPToOpenOnBrowse = gsCometFilesRootPathBS
@@ -73,8 +73,8 @@ Module basGlobalVariables
 
                     'use the folder only if it exists
                     If Not fncNullOrZLSOrEmpty(gsCometFilesRootPathBS) Then
-                        If Right(gsCometFilesRootPathBS, 1) <> "\" Then
-                            gsCometFilesRootPathBS &= "\"
+                        If Right(gsCometFilesRootPathBS, 1) <> Path.DirectorySeparatorChar Then
+                            gsCometFilesRootPathBS &= Path.DirectorySeparatorChar
                         End If
                         If fncDoesFolderExist(gsCometFilesRootPathBS) = SUCCESS Then
                             gsDefaultDPToOpenOnBrowse = gsCometFilesRootPathBS
