@@ -17,24 +17,45 @@ Public Class DropandDragTests
 
     ''' <summary>
     ''' Once the popup is idle: with "/Drop=file" among the arguments, raises the box's drag events
-    ''' with that file and prints the effect, the box and the X clipboard (read by xclip while the
-    ''' popup still owns it); else prints its labels and default browse folder. Then closes it.
+    ''' with that file and prints the effect; with "/Browse=name", clicks Browse... and, in the file
+    ''' dialog's own idle, types that name and accepts; either way then prints the box and the X
+    ''' clipboard (read by xclip while the popup still owns it). Else prints its labels and default
+    ''' browse folder. Then closes it.
     ''' </summary>
     Public Shared Sub RegisterProbe()
         Dim fDone As Boolean = False
+        Dim fChosen As Boolean = False
         AddHandler Application.Idle,
             Sub()
+                Dim sDrop As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Drop="))
+                Dim sBrowse As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Browse="))
+                If sBrowse IsNot Nothing AndAlso Application.OpenForms.Count > 1 Then
+                    If fChosen Then Return
+                    fChosen = True
+                    Dim frmDialog As Form = Application.OpenForms(1)
+                    frmDialog.ActiveControl.Text = sBrowse.Substring(8)
+                    frmDialog.AcceptButton.PerformClick()
+                    Return
+                End If
                 If fDone OrElse Application.OpenForms.Count = 0 Then Return
                 fDone = True
                 Dim frm As Form = Application.OpenForms(0)
-                Dim sDrop As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Drop="))
+                Dim txtBox As Control = frm.Controls("txtDropAndDragHere")
                 If sDrop IsNot Nothing Then
-                    Dim txtBox As Control = frm.Controls("txtDropAndDragHere")
                     Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, {sDrop.Substring(6)}), 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
                     For Each sEvent As String In {"OnDragEnter", "OnDragDrop"}
                         GetType(Control).GetMethod(sEvent, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(txtBox, {e})
                     Next
                     Console.WriteLine("Effect=" & e.Effect.ToString())
+                ElseIf sBrowse IsNot Nothing Then
+                    CType(frm.Controls("cmdBrowse"), Button).PerformClick()
+                Else
+                    Console.WriteLine(frm.Controls("lblVersion").Text)
+                    Console.WriteLine(frm.Controls("lblCopyright").Text)
+                    Dim tGlobals As Type = Reflection.Assembly.GetEntryAssembly().GetType("Drop_and_Drag_to_Clipboard.basGlobalVariables")
+                    Console.WriteLine("Default=" & tGlobals.GetField("gsDefaultDPToOpenOnBrowse").GetValue(Nothing))
+                End If
+                If sDrop IsNot Nothing OrElse sBrowse IsNot Nothing Then
                     Console.WriteLine("Box=" & txtBox.Text)
                     Dim pXclip As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard -o") With {.UseShellExecute = False, .RedirectStandardOutput = True})
                     Dim tOut = pXclip.StandardOutput.ReadToEndAsync()
@@ -44,11 +65,6 @@ Public Class DropandDragTests
                         Threading.Thread.Sleep(20)
                     Loop
                     Console.WriteLine("Clipboard=" & tOut.Result)
-                Else
-                    Console.WriteLine(frm.Controls("lblVersion").Text)
-                    Console.WriteLine(frm.Controls("lblCopyright").Text)
-                    Dim tGlobals As Type = Reflection.Assembly.GetEntryAssembly().GetType("Drop_and_Drag_to_Clipboard.basGlobalVariables")
-                    Console.WriteLine("Default=" & tGlobals.GetField("gsDefaultDPToOpenOnBrowse").GetValue(Nothing))
                 End If
                 frm.Close()
             End Sub
@@ -77,8 +93,9 @@ Public Class DropandDragTests
     End Sub
 
     ''' <summary>
-    ''' D1: /DefaultPath= of a missing folder falls back to CometPath= in Comet.ini, then in
-    ''' CometRun.ini, each only where its folder exists (kept with a backslash added); else none.
+    ''' D1, D3: /DefaultPath= of a missing folder falls back to CometPath= in Comet.ini, then in
+    ''' CometRun.ini, each only where its folder exists (kept with the platform's separator added,
+    ''' so a file chosen there with Browse... has that folder's path); else none.
     ''' </summary>
     Public Shared Sub TestDefaultFolderFallsBackToCometIniThenCometRunIni()
         Dim sFolder As String = TestRunner.NewFolderWithBuildOf("DropandDragtoClipboard")
@@ -89,10 +106,15 @@ Public Class DropandDragTests
 
         WriteIni("Comet.ini", sFromComet)
         WriteIni("CometRun.ini", sFromRun)
-        TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & sFromComet & "\" & vbLf)
+        TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & sFromComet & Path.DirectorySeparatorChar & vbLf)
 
         WriteIni("Comet.ini", Path.Combine(sFolder, "gone"))
-        TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & sFromRun & "\" & vbLf)
+        TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & sFromRun & Path.DirectorySeparatorChar & vbLf)
+        Dim sPick As String = Path.Combine(sFromRun, "pick.txt")
+        File.WriteAllText(sPick, "x")
+        Dim sChosen As String = TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing & " /Browse=pick.txt", sFolder)
+        TestRunner.CheckHas(sChosen, "Box=" & sPick & vbLf)
+        TestRunner.CheckHas(sChosen, "Clipboard=" & sPick & vbLf)
 
         WriteIni("CometRun.ini", Path.Combine(sFolder, "gone"))
         TestRunner.CheckHas(TestRunner.RunChild("DropandDragTests.ProbeStart", sMissing, sFolder), "Default=" & vbLf)
