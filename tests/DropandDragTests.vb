@@ -25,10 +25,10 @@ Public Class DropandDragTests
     Public Shared Sub RegisterProbe()
         Dim fDone As Boolean = False
         Dim fChosen As Boolean = False
+        Dim sDrop As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Drop="))
+        Dim sBrowse As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Browse="))
         AddHandler Application.Idle,
             Sub()
-                Dim sDrop As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Drop="))
-                Dim sBrowse As String = Environment.GetCommandLineArgs().FirstOrDefault(Function(s) s.StartsWith("/Browse="))
                 If sBrowse IsNot Nothing AndAlso Application.OpenForms.Count > 1 Then
                     If fChosen Then Return
                     fChosen = True
