@@ -70,8 +70,9 @@ Public Class EMailClientTests
     ''' <summary>
     ''' E1 with the SQL login: the queued rows are sent and written back, the row not queued is left
     ''' alone. A good row goes to every To (split on ';' and ','), CC and BCC address with its
-    ''' attachment; a row with no sender goes out on the retry from the default sender; a row whose
-    ''' only recipient has no '@' (and no sender) fails on the retry too and stays queued with the error.
+    ''' attachment; a row with no sender, or with a sender that is no e-mail address, goes out on the
+    ''' retry from the default sender; a row whose only recipient has no '@' (and no sender) fails on
+    ''' the retry too and stays queued with the error.
     ''' </summary>
     Public Shared Sub TestSendsTheQueuedEMailAndWritesEachOutcome()
         Dim sFolder As String = TestRunner.NewFolder()
@@ -85,11 +86,12 @@ Public Class EMailClientTests
             QueueEMail(iPort, "a@x.example; b@x.example,c@x.example", "sender@comet.example", "Good " & sTag, sAttachment, "", "cc@x.example", "bcc@x.example")
             QueueEMail(iPort, "nobody", "", "No recipient " & sTag, "", "")
             QueueEMail(iPort, "d@x.example", "", "No sender " & sTag, "", "")
+            QueueEMail(iPort, "f@x.example", "Sales Team", "Bad sender " & sTag, "", "")
             QueueEMail(iPort, "e@x.example", "sender@comet.example", "Not queued " & sTag, "", "", piReadyToSend:=0)
 
             Dim sOutput As String = ""
             Dim iExit As Integer = TestRunner.RunProgram(msExe, "/SQLServerName=127.0.0.1," & iPort & " /SQLDatabaseName=Comet /SMTPServerAddress=127.0.0.1 /UseWindowsAuthenticationForSQL=No /SQLUserName=comet /SQLPassword=secret", sFolder, sOutput)
-            TestRunner.CheckHas(sOutput, "E-mails processed=3" & vbLf & "Send list:" & vbCrLf & "1/Good " & sTag & vbCrLf & "2/No recipient " & sTag & vbCrLf & "3/No sender " & sTag & vbLf)
+            TestRunner.CheckHas(sOutput, "E-mails processed=4" & vbLf & "Send list:" & vbCrLf & "1/Good " & sTag & vbCrLf & "2/No recipient " & sTag & vbCrLf & "3/No sender " & sTag & vbCrLf & "4/Bad sender " & sTag & vbLf)
             TestRunner.CheckHas(sOutput, "Error with e-mail ID#2/ Send error :")
             TestRunner.Check(iExit = 1, "exit code " & iExit)
 
@@ -107,17 +109,20 @@ Public Class EMailClientTests
 
             TestRunner.Check(EMailRow(iPort, 3)("SendResults_tblEMailLog") = "SENT", "row 3 not SENT")
             TestRunner.CheckHas(ReceivedMail("No sender " & sTag), "X-MailFrom: default@comet.example" & vbLf)
-            TestRunner.Check(IsDBNull(EMailRow(iPort, 4)("SendResults_tblEMailLog")), "row 4 was sent")
+            TestRunner.Check(EMailRow(iPort, 4)("SendResults_tblEMailLog") = "SENT", "row 4 not SENT")
+            TestRunner.CheckHas(ReceivedMail("Bad sender " & sTag), "X-MailFrom: default@comet.example" & vbLf)
+            TestRunner.Check(IsDBNull(EMailRow(iPort, 5)("SendResults_tblEMailLog")), "row 5 was sent")
         Finally
             pSql.Kill()
         End Try
     End Sub
 
     ''' <summary>
-    ''' SQL login rules: a wrong password stops at the connection with SQL Server's message, a missing
-    ''' /SQLPassword= is named before anything is read; the queued row stays as it was.
+    ''' Switch rules: a wrong password stops at the connection with SQL Server's message, a missing
+    ''' /SQLPassword= or an /SMTPPort= that is not a number is named before anything is read; the
+    ''' queued row stays as it was.
     ''' </summary>
-    Public Shared Sub TestSqlLoginErrorsSendNothing()
+    Public Shared Sub TestSqlLoginAndPortErrorsSendNothing()
         Dim sFolder As String = TestRunner.NewFolder()
         Dim iPort As Integer
         Dim pSql As Process = StartSqlServer(sFolder, iPort)
@@ -131,6 +136,10 @@ Public Class EMailClientTests
 
             iExit = TestRunner.RunProgram(msExe, sSwitches, sFolder, sOutput)
             TestRunner.CheckHas(sOutput, "Using SQL Authentication and no value provided for command line /SQLPassword= provided")
+            TestRunner.Check(iExit = 1, "exit code " & iExit)
+
+            iExit = TestRunner.RunProgram(msExe, sSwitches & " /SQLPassword=secret /SMTPPort=2S", sFolder, sOutput)
+            TestRunner.CheckHas(sOutput, "The SMTP port provided in command line /SMTPPort= is not a number: 2S")
             TestRunner.Check(iExit = 1, "exit code " & iExit)
             TestRunner.Check(IsDBNull(EMailRow(iPort, 1)("SendResults_tblEMailLog")), "the row was touched")
         Finally

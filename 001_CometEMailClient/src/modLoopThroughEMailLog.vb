@@ -159,7 +159,8 @@ Module modLoopThroughEMailLog
         End If
 
         ' An empty or zero port becomes 25. Other numbers are cut to whole numbers: "587.9" gives
-        ' "587". The value is kept as text and turned back into an Integer for every send.
+        ' "587"; anything else is named and nothing is sent. The value is kept as text and turned
+        ' back into an Integer for every send.
         sTempHolder = fncLookupCommandLineArgument("/SMTPPort=")
 
         If sTempHolder = "" Then
@@ -171,6 +172,9 @@ Module modLoopThroughEMailLog
                 Else
                     sSMTPPortOrZeroFor25 = Format$(Int(CDbl(sTempHolder)), "0")
                 End If
+            Else
+                gfErrorsFound = True
+                Return "The SMTP port provided in command line /SMTPPort= is not a number: " & sTempHolder
             End If
 
         End If

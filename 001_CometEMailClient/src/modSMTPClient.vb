@@ -51,7 +51,12 @@ Module modSMTPClient
             eBodyMailMessage.Subject = psSubject
 
             If psFrom <> "" Then
-                eBodyMailMessage.From = New MailAddress(psFrom)
+                Try
+                    eBodyMailMessage.From = New MailAddress(psFrom)
+                Catch ex As Exception
+                    sResult = "Bad e-mail from address:" & psFrom & " " & ex.Message
+                    Return sResult
+                End Try
             Else
                 sResult = "No E-Mail from specified"
                 Return sResult
