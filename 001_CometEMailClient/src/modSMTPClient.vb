@@ -182,6 +182,10 @@ Module modSMTPClient
                     sResult = "Send error :" & ex.ToString
                 End If
                 Return sResult
+            Finally
+                ' Releases the attachment files, whether the send went out or not.
+                eBodyMailMessage.Dispose()
+                eSMTPMessage.Dispose()
             End Try
 
             ' The mail has gone out, but this text is not the success string. The caller then
