@@ -6,10 +6,11 @@ Imports System.Reflection
 Public Class CometRunTests
 
     ''' <summary>
-    ''' Child: runs basMain.Main of the CometRun.exe in the current folder and prints what the splash
-    ''' shows and the stop flag.
+    ''' Child: runs basMain.Main of the CometRun.exe in the current folder, answering OK to a message
+    ''' box it shows (the lock file prompt), and prints what the splash shows and the stop flag.
     ''' </summary>
     Public Shared Sub ShowSplashAfterMain()
+        AddHandler Application.Idle, Sub() If Application.OpenForms.Count > 0 Then Application.OpenForms(Application.OpenForms.Count - 1).DialogResult = DialogResult.OK
         Dim asm As Assembly = Assembly.LoadFrom(Path.Combine(Environment.CurrentDirectory, "CometRun.exe"))
         Dim tMain As Type = asm.GetType("CometRun.basMain")
         tMain.GetMethod("Main").Invoke(Nothing, Nothing)
@@ -140,10 +141,15 @@ Public Class CometRunTests
     ''' <summary>
     ''' C2: a multi-copy launch deletes zComet copies older than Days to Keep Temp Files, copies the
     ''' server frontend to a new zComet&lt;time&gt;&lt;user&gt;.accde, makes &lt;user&gt;_INI.mdb,
-    ''' starts Access with both, and the splash closes by itself.
+    ''' starts Access with both, and the splash closes by itself. A CometPathOld= line above
+    ''' CometPath= is not taken for it, and Office found by its 32-bit InstallRoot key takes the
+    ''' 32-bit frontend.
     ''' </summary>
     Public Shared Sub TestMultiCopyLaunch()
         Dim sFolder As String = NewSite()
+        Dim sIni As String = Path.Combine(sFolder, "CometRun.ini")
+        File.WriteAllText(sIni, "CometPathOld=" & sFolder & "/oldserver/" & vbCrLf & File.ReadAllText(sIni))
+        Directory.CreateDirectory(Path.Combine(sFolder, "registry/LocalMachine/software/wow6432node/microsoft/office/16.0/common/installroot"))
         Dim sOld As String = Path.Combine(sFolder, "zComet20240101000000" & User & ".accde")
         Dim sRecent As String = Path.Combine(sFolder, "zComet20240102000000" & User & ".accde")
         File.WriteAllText(sOld, "")
@@ -163,6 +169,8 @@ Public Class CometRunTests
     ''' <summary>
     ''' C3: single-user launches keep one Comet16.accde: copied when missing, refreshed while no
     ''' server date is stored for it and when Date New Version Copied changes, kept while it is current.
+    ''' A refresh after the lock file prompt stores the date too; a new date whose frontend is missing
+    ''' on the server stops and stores none, so the next launch refreshes.
     ''' </summary>
     Public Shared Sub TestSingleUserLaunchRefreshesOnNewServerDate()
         Dim sFolder As String = NewSite("Single Comet Launch Mode=Yes")
@@ -181,6 +189,24 @@ Public Class CometRunTests
             TestRunner.Check(File.ReadAllText(sLocal) = asStep(2), "with server " & asStep(0) & " of " & asStep(1) & " the local frontend is " & File.ReadAllText(sLocal))
         Next
         TestRunner.CheckHas(File.ReadAllText(Path.Combine(sFolder, "CometRunLogFile.txt")), "Setting Comet version key to 2024-02-01 10:00")
+
+        Dim sServer As String = Path.Combine(sFolder, "server/Update/Comet16.accde")
+        File.WriteAllText(Path.Combine(sFolder, "Comet16.laccdb"), "")
+        File.WriteAllText(sServer, "frontend v5")
+        SetServerDate(sFolder, "2024-03-01 10:00")
+        TestRunner.CheckHas(RunMain(sFolder), "The lockfile")
+        File.WriteAllText(sServer, "frontend v6")
+        TestRunner.Check(Not RunMain(sFolder).Contains("The lockfile"), "the lock file prompt came again for a date already copied")
+        TestRunner.Check(File.ReadAllText(sLocal) = "frontend v5", "after the lock file prompt the local frontend is " & File.ReadAllText(sLocal))
+
+        File.Delete(sServer)
+        SetServerDate(sFolder, "2024-04-01 10:00")
+        Dim tNotepad As Task(Of String) = Task.Run(Function() EndNotepad(sFolder))
+        TestRunner.CheckHas(RunMain(sFolder), "Stopped=True")
+        tNotepad.Wait()
+        File.WriteAllText(sServer, "frontend v7")
+        RunMain(sFolder)
+        TestRunner.Check(File.ReadAllText(sLocal) = "frontend v7", "after a stop on a missing server frontend the local frontend is " & File.ReadAllText(sLocal))
     End Sub
 
     ''' <summary>
@@ -219,7 +245,7 @@ Public Class CometRunTests
     ''' <summary>
     ''' Single-user refresh rules: a local frontend over Max Frontend File Size Before Replacement, or
     ''' Always Replace Comet, is refreshed before any date check; with automatic update on, a missing
-    ''' version file or one without a date stops the launch.
+    ''' version file or one without a date stops the launch; with it off, so does a blank CometPath=.
     ''' </summary>
     Public Shared Sub TestSingleUserRefreshRules()
         Dim sFolder As String = NewSite("Single Comet Launch Mode=Yes", "Max Frontend File Size Before Replacement=5")
@@ -245,7 +271,11 @@ Public Class CometRunTests
             TestRunner.CheckHas(sSplash, If(sVersionText Is Nothing, "could not find the new version control file", "'Date New Version Copied' cannot be read"))
             TestRunner.CheckHas(sSplash, "Stopped=True")
         Next
-        TestRunner.Check(Not File.Exists(Path.Combine(sFolder, "access/MSACCESS.txt")), "Access was started after a version file stop")
+        SetSettings(Path.Combine(sFolder, "Comet.ini"), "CometPath=", "Use Comet Automatic Update Process=No")
+        Dim tStopNotepad As Task(Of String) = Task.Run(Function() EndNotepad(sFolder))
+        TestRunner.CheckHas(RunMain(sFolder), "is missing the setting 'CometPath='")
+        TestRunner.CheckHas(tStopNotepad.Result, "CometRunLogFile.txt")
+        TestRunner.Check(Not File.Exists(Path.Combine(sFolder, "access/MSACCESS.txt")), "Access was started after a version file or CometPath stop")
     End Sub
 
     ''' <summary>

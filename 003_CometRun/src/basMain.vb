@@ -430,6 +430,7 @@ ERR_HANDLER:
         If fncNullOrZLSOrEmpty(lsServerRoot.ToString) = True Then
             subAppendToLog("The Comet loader settings file " & gsDPFEOfTextINIFile & " & is missing the setting 'CometPath=', the location of the support files root folder. Please either add the variable and value, or obtain a new settings file from the Comet application install folder, normally on the server in the Comet support files folder \Install\CometRights\CometRun.ini")
             gfStopLoadCondition = True
+            Exit Sub
         Else
             msCometServerRootDP_BS = lsServerRoot
         End If
@@ -835,6 +836,10 @@ ERR_HANDLER:
 
                 Else
                     subUpdateComet(False)
+                End If
+                ' The date is stored only once the copy has been made, so a failed copy is tried
+                ' again on the next launch.
+                If mfExitWithoutLaunch = False Then
                     'next line executed if registry versions differ and the app is present
                     subAppendToLog("Setting Comet version key to " & lsCurrentReleaseDateOnServer)
                     'write value to the local registry if it's not set correctly

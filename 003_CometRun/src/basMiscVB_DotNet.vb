@@ -152,19 +152,19 @@ Err_Handler:
                 ' HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Office\16.0\Common\InstallRoot
                 sOutlookBitnessKeyName =
                       "HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Common\InstallRoot"
-                ' Here any readable InstallRoot key decides. A key found under Wow6432Node returns
-                ' True, and one under the native path returns False.
+                ' Here any readable InstallRoot key decides. A key found under Wow6432Node, the
+                ' 32-bit registry view, returns False, and one under the native path returns True.
                 success = fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "", "", Nothing, fWOpenForWriteSucceeded)
                 If fWOpenForWriteSucceeded Then
-                    subAppendToLog("64 bit IR Found Office " & lFounWinHere.ToString)
-                    Return True
+                    subAppendToLog("32 bit IR Found Office " & lFounWinHere.ToString)
+                    Return False
                 End If
 
                 sOutlookBitnessKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Common\InstallRoot"
                 success = fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "", "", Nothing, fWOpenForWriteSucceeded)
                 If fWOpenForWriteSucceeded Then
-                    subAppendToLog("32 bit IR Found Office " & lFounWinHere.ToString)
-                    Return False
+                    subAppendToLog("64 bit IR Found Office " & lFounWinHere.ToString)
+                    Return True
                 End If
                 fncIsOffice64Bit = False
                 fncIsOffice64Bit = False
@@ -222,6 +222,13 @@ Err_Handler:
                 If lStartPosition = 0 Then Return ""
             End If
         End If
+        ' A match counts only where the name ends before a blank or an equals sign (or ends in
+        ' one itself), so "CometPath" passes over a "CometPathOld=" line and looks further on.
+        Do Until Right(psVariableName, 1) = "=" Or InStr(" =", Mid$(sOriginalEntireINIFileText, lStartPosition + Len(psVariableName), 1)) > 0
+            lStartPosition = InStr(lStartPosition + 1, sOriginalEntireINIFileText, IIf(pfRequireCRLFAtStartOfVariable, vbCrLf, "") & psVariableName, vbTextCompare)
+            If lStartPosition = 0 Then Return ""
+            If pfRequireCRLFAtStartOfVariable Then lStartPosition += 2
+        Loop
         ' move forward from the variable name to after, then skip any blanks and equals signs
         Dim lValueStartPosition As Int32 = lStartPosition + Len(psVariableName) + 0
         Dim sChar As String
