@@ -91,9 +91,9 @@ Public Function fncExtractDrivePathFromDPFE(ByVal psDPFE As String, ByVal pfExtr
     '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
     If Right$(psDPFE, 1) = "\" Then
         ' A single trailing backslash is dropped and the result returned at once, so "C:\Data\"
-        ' gives "C:\Data" and "C:\" gives "C:". Only doubled trailing backslashes reach the loop
-        ' below.
-        If Mid$(psDPFE, Len(psDPFE) - 1, 1) <> "\" Then
+        ' gives "C:\Data". A drive root such as "C:\" and doubled trailing backslashes reach the
+        ' loop below, and a drive root keeps its backslash there.
+        If Mid$(psDPFE, Len(psDPFE) - 1, 1) <> "\" And Mid$(psDPFE, Len(psDPFE) - 1, 1) <> ":" Then
             fncExtractDrivePathFromDPFE = Left$(psDPFE, Len(psDPFE) - 1)
             GoTo PROC_EXIT
         End If

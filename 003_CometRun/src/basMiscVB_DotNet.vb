@@ -352,6 +352,8 @@ Exit_Function:
         Exit Function
 Err_Handler:
         fncExtractINIValueFromFile = ""
+        ' A read that fails after the open still closes the file.
+        FileClose(lHandle)
         Resume Exit_Function
 
     End Function

@@ -219,6 +219,8 @@ Module basRegistry_DotNet
 
             Exit Function
 
+        Finally
+            If Not IsNothing(oKey) Then oKey.Close()
         End Try
 
     End Function
@@ -256,6 +258,7 @@ Module basRegistry_DotNet
             If objUserApp Is Nothing Then
                 objUserApp = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\\Microsoft\\TestApp\\1.0")
             End If
+            objUserApp.Close()
 
             fncCreateRegistryValueUNFINISHED = "** SUCCESS **"
 
@@ -287,6 +290,8 @@ Module basRegistry_DotNet
 
             fncSetRegistryValueUNFINISHED = ex.Message.ToString
 
+        Finally
+            If Not IsNothing(oSetKey) Then oSetKey.Close()
         End Try
 
     End Function

@@ -57,7 +57,7 @@ Module basxUnused_Obsolete
         sText = sText & ";        Enter the date the new version was copied.  You may optionally use the Comet version date. " _
                     & " Either date will work. " & vbCrLf
         sText = sText & ";        It must contain one line, the variable (a new line starting with):" _
-                    & "Date New Version Copied=" & Format(Now, "yyyy-MM-dd hh:mm") & vbCrLf & vbCrLf
+                    & "Date New Version Copied=" & Format(Now, "yyyy-MM-dd HH:mm") & vbCrLf & vbCrLf
         sRtn = fncCreateTextFile(sDPFEOfINIFile, sText, False)
         ' Any return other than the exact success marker is treated as error text.
         If sRtn <> "** SUCCESS **" Then
