@@ -78,6 +78,7 @@ Public Class BrowsePopup
                 msLastParentPath = fncReturnParentDirBS(strFileName)
             End If
         End If
+        fd.Dispose()
 
     End Sub
 

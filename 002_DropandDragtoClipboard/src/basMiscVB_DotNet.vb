@@ -142,6 +142,8 @@ ErrorHandler:
 
         Catch
             Return False
+        Finally
+            If Key IsNot Nothing Then Key.Close()
         End Try
 
 
@@ -275,6 +277,8 @@ ExitProc:
         Exit Function
 ErrHandler:
         fncExtractINIValueFromFile = ""
+        ' A read that fails after the open still closes the file.
+        FileClose(byteFileNumber)
         Resume ExitProc
 
     End Function
