@@ -39,7 +39,7 @@ Module modLoopThroughEMailLog
 
         Dim flagUseHTML As Boolean = False
         Dim flagUseDesktopLoginCredentials As Boolean = False
-        Dim flagUseSeafoodForDBSecurityIntegratedSQL As Boolean = False
+        Dim flagUseWindowsAuthenticationForSQL As Boolean = False
 
         Dim sSQLServerName As String = ""
         Dim sSQLDatabaseName As String = ""
@@ -92,15 +92,15 @@ Module modLoopThroughEMailLog
         ' switches to SQL login, which then needs both user name and password.
         sTempHolder = fncLookupCommandLineArgument("/UseWindowsAuthenticationForSQL=")
         If sTempHolder = "" Then
-            flagUseSeafoodForDBSecurityIntegratedSQL = True
+            flagUseWindowsAuthenticationForSQL = True
             subAddToStatusText("Using Windows Authentication for SQL set to true-command line switch omitted")
         Else
             Select Case sTempHolder
                 Case "Yes", "Y", "y", "yes", "True", "T", "t", "1"
-                    flagUseSeafoodForDBSecurityIntegratedSQL = True
+                    flagUseWindowsAuthenticationForSQL = True
                     subAddToStatusText("Using Windows Authentication for SQL = true ")
                 Case Else
-                    flagUseSeafoodForDBSecurityIntegratedSQL = False
+                    flagUseWindowsAuthenticationForSQL = False
                     subAddToStatusText("Using standard SQL authentication")
 
                     sSQLUsername = fncLookupCommandLineArgument("/SQLUserName=")
@@ -196,7 +196,7 @@ Module modLoopThroughEMailLog
 
 
         ' User ID and password are only added to the connection string on the SQL-login branch.
-        If flagUseSeafoodForDBSecurityIntegratedSQL Then
+        If flagUseWindowsAuthenticationForSQL Then
             sLoginCredentials = "Server=" & sSQLServerName & ";" & "Integrated Security=true;Database=" & sSQLDatabaseName
         Else
             sLoginCredentials = "Server=" & sSQLServerName & ";" & "Integrated Security=false;Database=" & sSQLDatabaseName

@@ -15,7 +15,7 @@ Module modSMTPClient
                                 ByVal psSMTPLoginName As String, ByVal psSMTPPassword As String, ByVal psAttachment1 As String, ByVal psAttachment2 As String, ByVal psAttachment3 As String) As String
         '6/22/2020 modified for multiple recipients
         Dim eBodyMailMessage As New MailMessage 'instance of mail message object
-        Dim eSMTPMessage As New SmtpClient 'instance of SMTPClient for authentication credentials
+        Dim eSMTPClient As New SmtpClient 'instance of SMTPClient for authentication credentials
         Dim lMailRecipientCount As Long = 0
         Dim lParseCounterIndex_IncomingIntoFunction As Long = 0
         Dim sResult As String
@@ -27,24 +27,24 @@ Module modSMTPClient
             Return sResult
         Else
 
-            eSMTPMessage.Host = psSMTPServerAddress
+            eSMTPClient.Host = psSMTPServerAddress
             ' Port 25 sends without SSL. Any other port, for example 587, turns EnableSsl on.
             If piSMTPPortOrZeroFor25 = 0 Then piSMTPPortOrZeroFor25 = 25
             If piSMTPPortOrZeroFor25 = 25 Then
-                eSMTPMessage.EnableSsl = False
+                eSMTPClient.EnableSsl = False
             Else
-                eSMTPMessage.EnableSsl = True
+                eSMTPClient.EnableSsl = True
             End If
-            eSMTPMessage.Port = piSMTPPortOrZeroFor25
+            eSMTPClient.Port = piSMTPPortOrZeroFor25
 
             If pfUseDesktopLoginCredentialsForEMail Then
-                eSMTPMessage.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
+                eSMTPClient.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
 
             Else
-                eSMTPMessage.Credentials = New System.Net.NetworkCredential(psSMTPLoginName, psSMTPPassword)
+                eSMTPClient.Credentials = New System.Net.NetworkCredential(psSMTPLoginName, psSMTPPassword)
 
             End If
-            eSMTPMessage.DeliveryMethod = SmtpDeliveryMethod.Network
+            eSMTPClient.DeliveryMethod = SmtpDeliveryMethod.Network
 
             ' An empty subject is replaced, so the message never goes out without one.
             If psSubject = "" Then psSubject = "Comet E-Mail Notification"
@@ -174,7 +174,7 @@ Module modSMTPClient
             eBodyMailMessage.IsBodyHtml = pfUseHTML
 
             Try
-                eSMTPMessage.Send(eBodyMailMessage)
+                eSMTPClient.Send(eBodyMailMessage)
             Catch ex As Exception
                 If sInvalidEMailAddress <> "" Then
                     sResult = ex.ToString & " Invalid e-mail addresses found:" & sInvalidEMailAddress
@@ -185,7 +185,7 @@ Module modSMTPClient
             Finally
                 ' Releases the attachment files, whether the send went out or not.
                 eBodyMailMessage.Dispose()
-                eSMTPMessage.Dispose()
+                eSMTPClient.Dispose()
             End Try
 
             ' The mail has gone out, but this text is not the success string. The caller then
