@@ -100,27 +100,26 @@ Err_Handler:
         Dim sValue As String = ""
         ' the following outlook keys were for Office 2016/2019 saerch for bitness if a newer version - 16 is 2016
         ' add the "bitness" value which will have vakues of "x86" or "x64" to denote the office bit values
-        '       HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Outlook", 
-        '       HKEY_LOCAL_MACHINE\Software\Wow6432Node\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Outlook", 
+        '       HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\" & Format(lOfficeVersion, "0") & ".0\Outlook", 
+        '       HKEY_LOCAL_MACHINE\Software\Wow6432Node\Microsoft\Office\" & Format(lOfficeVersion, "0") & ".0\Outlook", 
         '       IR Keys may not work for machines that have both 32 and 64 bit programs installed. Office 2016 Click to run
         '       probably includes both bit programs - need to monitor to see. Use Files of "Outlook.exe" for 64 bit
         ' and    "C:\Program Files (x86)\Microsoft Office\Office16\Outlook.exe" for 32 bit 
         Dim sOutlookBitnessKeyName As String
-        Dim lFounWinHere As Long
-        Dim success As String
-        Dim fWOpenForWriteSucceeded As Boolean
+        Dim lOfficeVersion As Long
+        Dim fRegistryKeyExists As Boolean
         subAppendToLog("Checking if Office is 64 bit with Office version " & intAccessVersion)
         Try
             ' Versions are tried newest first, from 17 down to 14, so the first readable Bitness
             ' key decides. intAccessVersion is only logged and does not select a key.
-            For lFounWinHere = 17 To 14 Step -1
+            For lOfficeVersion = 17 To 14 Step -1
 
                 ' Example: for 16 this builds "...\Office\16.0\Outlook".
-                sOutlookBitnessKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Outlook"
-                ' The decision rests on fWOpenForWriteSucceeded, not on the returned string. A
+                sOutlookBitnessKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\" & Format(lOfficeVersion, "0") & ".0\Outlook"
+                ' The decision rests on fRegistryKeyExists, not on the returned string. A
                 ' value other than "x64" or "x86" moves on to the next version.
-                success = fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "Bitness", sValue, Nothing, fWOpenForWriteSucceeded)
-                If fWOpenForWriteSucceeded Then
+                fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "Bitness", sValue, Nothing, fRegistryKeyExists)
+                If fRegistryKeyExists Then
                     subAppendToLog("Outlook Key value sBV:" & sValue)
                     If sValue = "x64" Then
                         Return True
@@ -131,12 +130,12 @@ Err_Handler:
             Next
             subAppendToLog("No Outlook BV1 found")
 
-            For lFounWinHere = 17 To 14 Step -1
+            For lOfficeVersion = 17 To 14 Step -1
                 ' Same search under the 32-bit registry view, used only after no native key gave
                 ' an answer.
-                sOutlookBitnessKeyName = "HKEY_LOCAL_MACHINE\Software\Wow6432Node\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Outlook"
-                success = fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "Bitness", sValue, Nothing, fWOpenForWriteSucceeded)
-                If fWOpenForWriteSucceeded Then
+                sOutlookBitnessKeyName = "HKEY_LOCAL_MACHINE\Software\Wow6432Node\Microsoft\Office\" & Format(lOfficeVersion, "0") & ".0\Outlook"
+                fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "Bitness", sValue, Nothing, fRegistryKeyExists)
+                If fRegistryKeyExists Then
                     subAppendToLog("Outlook Key value sBV:" & sValue)
                     If sValue = "x64" Then
                         Return True
@@ -147,26 +146,25 @@ Err_Handler:
             Next
             subAppendToLog("No Outlook BV2 found")
             'now find an IR directory if no Outlook Bitness value was present 
-            For lFounWinHere = 16 To 14 Step -1
+            For lOfficeVersion = 16 To 14 Step -1
                 ' C:\Program Files (x86)\Microsoft Office\Office16\Outlook.exe
                 ' HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Office\16.0\Common\InstallRoot
                 sOutlookBitnessKeyName =
-                      "HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Common\InstallRoot"
+                      "HKEY_LOCAL_MACHINE\SOFTWARE\Wow6432Node\Microsoft\Office\" & Format(lOfficeVersion, "0") & ".0\Common\InstallRoot"
                 ' Here any readable InstallRoot key decides. A key found under Wow6432Node, the
                 ' 32-bit registry view, returns False, and one under the native path returns True.
-                success = fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "", "", Nothing, fWOpenForWriteSucceeded)
-                If fWOpenForWriteSucceeded Then
-                    subAppendToLog("32 bit IR Found Office " & lFounWinHere.ToString)
+                fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "", "", Nothing, fRegistryKeyExists)
+                If fRegistryKeyExists Then
+                    subAppendToLog("32 bit IR Found Office " & lOfficeVersion.ToString)
                     Return False
                 End If
 
-                sOutlookBitnessKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\" & Format(lFounWinHere, "0") & ".0\Common\InstallRoot"
-                success = fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "", "", Nothing, fWOpenForWriteSucceeded)
-                If fWOpenForWriteSucceeded Then
-                    subAppendToLog("64 bit IR Found Office " & lFounWinHere.ToString)
+                sOutlookBitnessKeyName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Office\" & Format(lOfficeVersion, "0") & ".0\Common\InstallRoot"
+                fncReadRegistryValue_DotNetAdvanced(sOutlookBitnessKeyName, "", "", Nothing, fRegistryKeyExists)
+                If fRegistryKeyExists Then
+                    subAppendToLog("64 bit IR Found Office " & lOfficeVersion.ToString)
                     Return True
                 End If
-                fncIsOffice64Bit = False
                 fncIsOffice64Bit = False
 
             Next
