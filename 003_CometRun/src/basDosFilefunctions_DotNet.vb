@@ -187,7 +187,7 @@ Public Function fncDoesFileExist(ByVal psDPFE As String) As String
     Catch ex As Exception
 
         MsgBox(ex.Message, MsgBoxStyle.Exclamation Or MsgBoxStyle.ApplicationModal, "Problem checking if file exists")
-        fncDoesFileExist = "Failure on fncDoesFileExist: " & ex.Message.ToString
+        fncDoesFileExist = "Failure on fncDoesFileExist: " & ex.Message
     End Try
 End Function
 ''***********************************************************************************************
@@ -275,12 +275,11 @@ Public Function fncExtractFileNameFromFE(ByVal psFileExtension As String) As Str
 
     Dim iCounter As Integer
     If Trim$(psFileExtension) = "" Then fncExtractFileNameFromFE = "" : Exit Function
-    If Trim$(psFileExtension.ToString) = "" Then fncExtractFileNameFromFE = "" : Exit Function
 
-    For iCounter = Len(psFileExtension.ToString) To 1 Step -1
+    For iCounter = Len(psFileExtension) To 1 Step -1
         ' Returns the trimmed text before the last period, so "report.v2.txt" gives "report.v2". A
         ' name with no period falls through to "".
-        If Mid$(psFileExtension.ToString, iCounter, 1) = "." Then fncExtractFileNameFromFE = Trim$(Left$(psFileExtension.ToString, iCounter - 1)) : Exit Function
+        If Mid$(psFileExtension, iCounter, 1) = "." Then fncExtractFileNameFromFE = Trim$(Left$(psFileExtension, iCounter - 1)) : Exit Function
     Next
 
     fncExtractFileNameFromFE = ""

@@ -268,7 +268,7 @@ ERR_HANDLER:
         ' CometPath is the server root that every copy comes from. Without it there is no source
         ' folder, so the load stops here.
         lsServerRoot = fncExtractINIValueFromFile("CometPath", gsDPFEOfTextINIFile, True, "")
-        If fncNullOrZLSOrEmpty(lsServerRoot.ToString) = True Then
+        If fncNullOrZLSOrEmpty(lsServerRoot) = True Then
             subAppendToLog("The Comet loader settings file " & gsDPFEOfTextINIFile & " & is missing the setting 'CometPath=', the location of the support files root folder. Please either add the variable and value, or obtain a new settings file from the Comet application install folder, normally on the server in the Comet support files folder \Install\CometRights\CometRun.ini")
             gfStopLoadCondition = True
             Exit Sub
@@ -427,7 +427,7 @@ ERR_HANDLER:
         '2012-08-26 This value is more critical than most, so do a quick check to be sure it's there
         Dim lsServerRoot As String
         lsServerRoot = fncExtractINIValueFromFile("CometPath", gsDPFEOfTextINIFile, True, "")
-        If fncNullOrZLSOrEmpty(lsServerRoot.ToString) = True Then
+        If fncNullOrZLSOrEmpty(lsServerRoot) = True Then
             subAppendToLog("The Comet loader settings file " & gsDPFEOfTextINIFile & " & is missing the setting 'CometPath=', the location of the support files root folder. Please either add the variable and value, or obtain a new settings file from the Comet application install folder, normally on the server in the Comet support files folder \Install\CometRights\CometRun.ini")
             gfStopLoadCondition = True
             Exit Sub

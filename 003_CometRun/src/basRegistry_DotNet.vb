@@ -47,7 +47,7 @@ Module basRegistry_DotNet
 
         Catch ex As Exception
 
-            passbacksErrorMessageReturnsSUCCESS = ex.Message.ToString
+            passbacksErrorMessageReturnsSUCCESS = ex.Message
 
             fncReadRegistryValue_OldCodeWithDotNetUpdate = ""
 
@@ -95,7 +95,7 @@ Module basRegistry_DotNet
 
         Catch ex As Exception
 
-            fncReadRegistryValue_DotNetBasic = ex.Message.ToString
+            fncReadRegistryValue_DotNetBasic = ex.Message
             passbackStringValue = ""
             passbackLongValue32Bit = 0
 
@@ -211,7 +211,7 @@ Module basRegistry_DotNet
 
         Catch ex As Exception
 
-            fncReadRegistryValue_DotNetAdvanced = ex.Message.ToString
+            fncReadRegistryValue_DotNetAdvanced = ex.Message
 
             passbackStringValue = ""
             passbackLongValue32Bit = 0
@@ -288,7 +288,7 @@ Module basRegistry_DotNet
 
         Catch ex As Exception
 
-            fncSetRegistryValueUNFINISHED = ex.Message.ToString
+            fncSetRegistryValueUNFINISHED = ex.Message
 
         Finally
             If Not IsNothing(oSetKey) Then oSetKey.Close()

@@ -8,7 +8,7 @@ Module basWinAPI_DotNet
     Public Function fncGetTempDrivePathBS() As String
         On Error GoTo Err_Handler
         ' GetTempPath ends with a backslash, so callers can append a file name directly.
-        Return System.IO.Path.GetTempPath.ToString
+        Return System.IO.Path.GetTempPath()
 
 Exit_Function:
         Exit Function

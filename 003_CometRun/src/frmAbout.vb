@@ -68,7 +68,7 @@ Public Class frmAbout
             subOpenNotepad(gsDPFEOfTextINIFile)
         Catch ex As Exception
             Dim sHeadline As String = "Error opening settings file " + gsDPFEOfTextINIFile
-            MessageBox.Show(ex.Message.ToString, sHeadline, OK, Exclamation, Button1, DefaultDesktopOnly)
+            MessageBox.Show(ex.Message, sHeadline, OK, Exclamation, Button1, DefaultDesktopOnly)
         End Try
     End Sub
 
@@ -83,7 +83,7 @@ Public Class frmAbout
 
         Catch ex As Exception
             Timer1.Enabled = False
-            subAppendToLog(ex.Message.ToString)
+            subAppendToLog(ex.Message)
         End Try
     End Sub
 
@@ -92,7 +92,7 @@ Public Class frmAbout
             subOpenNotepad(gsLoaderLogFileDPFE)
         Catch ex As Exception
             Dim sHeadline As String = "Error opening log file file " + gsLoaderLogFileDPFE
-            MessageBox.Show(ex.Message.ToString, sHeadline, OK, Exclamation, Button1, DefaultDesktopOnly)
+            MessageBox.Show(ex.Message, sHeadline, OK, Exclamation, Button1, DefaultDesktopOnly)
         End Try
     End Sub
 
