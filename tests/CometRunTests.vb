@@ -21,7 +21,7 @@ Public Class CometRunTests
         Console.WriteLine("Stopped=" & tMain.GetField("gfStopLoadCondition").GetValue(Nothing).ToString)
     End Sub
 
-    ''' <summary>C1, C5: in a folder with no settings file the splash stays open with the message.</summary>
+    ''' <summary>In a folder with no settings file the splash stays open with the message.</summary>
     Public Shared Sub TestNoSettingsFileStaysOpenWithMessage()
         Dim sFolder As String = TestRunner.NewFolderWithBuildOf("CometRun")
         File.Delete(Path.Combine(sFolder, "CometRun.ini"))
@@ -139,7 +139,7 @@ Public Class CometRunTests
     End Function
 
     ''' <summary>
-    ''' C2: a multi-copy launch deletes zComet copies older than Days to Keep Temp Files, copies the
+    ''' A multi-copy launch deletes zComet copies older than Days to Keep Temp Files, copies the
     ''' server frontend to a new zComet&lt;time&gt;&lt;user&gt;.accde, makes &lt;user&gt;_INI.mdb,
     ''' starts Access with both, and the splash closes by itself. A CometPathOld= line above
     ''' CometPath= is not taken for it, and Office found by its 32-bit InstallRoot key takes the
@@ -167,7 +167,7 @@ Public Class CometRunTests
     End Sub
 
     ''' <summary>
-    ''' C3: single-user launches keep one Comet16.accde: copied when missing, refreshed while no
+    ''' Single-user launches keep one Comet16.accde: copied when missing, refreshed while no
     ''' server date is stored for it and when Date New Version Copied changes, kept while it is current.
     ''' A refresh after the lock file prompt stores the date too; a new date whose frontend is missing
     ''' on the server stops and stores none, so the next launch refreshes.
@@ -210,7 +210,7 @@ Public Class CometRunTests
     End Sub
 
     ''' <summary>
-    ''' C4: a loader named CometRDS.exe in single mode copies CometRun.exe to &lt;user&gt;.exe, makes
+    ''' A loader named CometRDS.exe in single mode copies CometRun.exe to &lt;user&gt;.exe, makes
     ''' &lt;user&gt;_INI.mdb and starts that copy, which runs the single-user launch of &lt;user&gt;.accde.
     ''' </summary>
     Public Shared Sub TestMultiUserLaunchStartsPerUserLoader()
@@ -225,7 +225,7 @@ Public Class CometRunTests
     End Sub
 
     ''' <summary>
-    ''' C5: a single-user launch whose CometPath has no Update/Comet16.accde stops: Access is not
+    ''' A single-user launch whose CometPath has no Update/Comet16.accde stops: Access is not
     ''' started, the splash stays open, and the log is written and shown in Notepad.
     ''' </summary>
     Public Shared Sub TestStopWritesLogAndShowsItInNotepad()

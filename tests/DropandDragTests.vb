@@ -70,7 +70,7 @@ Public Class DropandDragTests
             End Sub
     End Sub
 
-    ''' <summary>D1: the window shows its release and copyright and takes /DefaultPath= of a folder that exists.</summary>
+    ''' <summary>The window shows its release and copyright and takes /DefaultPath= of a folder that exists.</summary>
     Public Shared Sub TestStartShowsReleaseAndTakesDefaultPath()
         Dim sFolder As String = TestRunner.NewFolderWithBuildOf("DropandDragtoClipboard")
         Dim sDocuments As String = Directory.CreateDirectory(Path.Combine(sFolder, "documents")).FullName
@@ -80,7 +80,7 @@ Public Class DropandDragTests
         TestRunner.CheckHas(sShown, "Default=" & sDocuments & vbLf)
     End Sub
 
-    ''' <summary>D2: a file dropped on the box gives Copy and puts its path in the box and on the X clipboard.</summary>
+    ''' <summary>A file dropped on the box gives Copy and puts its path in the box and on the X clipboard.</summary>
     Public Shared Sub TestDropPutsPathOnClipboardAndInBox()
         Dim sFolder As String = TestRunner.NewFolderWithBuildOf("DropandDragtoClipboard")
         Dim sFile As String = Path.Combine(sFolder, "dropped file.txt")
@@ -93,7 +93,7 @@ Public Class DropandDragTests
     End Sub
 
     ''' <summary>
-    ''' D1, D3: /DefaultPath= of a missing folder falls back to CometPath= in Comet.ini, then in
+    ''' /DefaultPath= of a missing folder falls back to CometPath= in Comet.ini, then in
     ''' CometRun.ini, each only where its folder exists (kept with the platform's separator added,
     ''' so a file chosen there with Browse... has that folder's path); else none.
     ''' </summary>

@@ -12,7 +12,7 @@ Public Class EMailClientTests
     Private Shared ReadOnly msExe As String = TestRunner.RepoPath("out/CometEMailClient/CometEMailClient.exe")
     Private Const MailDir As String = "/tmp/comet-mail"
 
-    ''' <summary>E2: with no switches nothing is read, the missing one is named and the exit code is 1.</summary>
+    ''' <summary>With no switches nothing is read, the missing one is named and the exit code is 1.</summary>
     Public Shared Sub TestNoSwitchesNamesTheMissingServer()
         Dim sOutput As String = ""
         Dim iExit As Integer = TestRunner.RunProgram(msExe, "", TestRunner.NewFolder(), sOutput)
@@ -68,7 +68,7 @@ Public Class EMailClientTests
     End Function
 
     ''' <summary>
-    ''' E1 with the SQL login: the queued rows are sent and written back, the row not queued is left
+    ''' With the SQL login: the queued rows are sent and written back, the row not queued is left
     ''' alone. A good row goes to every To (split on ';' and ','), CC and BCC address with its
     ''' attachment; a row with no sender, or with a sender that is no e-mail address, goes out on the
     ''' retry from the default sender; a row whose only recipient has no '@' (and no sender) fails on
@@ -148,7 +148,7 @@ Public Class EMailClientTests
     End Sub
 
     ''' <summary>
-    ''' E1 with the Windows sign-in (no /UseWindowsAuthenticationForSQL=: Integrated Security through
+    ''' With the Windows sign-in (no /UseWindowsAuthenticationForSQL=: Integrated Security through
     ''' gss-ntlmssp and stubs/WindowsSignIn.txt) and /UseHTMLMailFormat=Yes: the message goes out as
     ''' HTML, HTMLFormatUsed_tblEMailLog records 1, and a missing attachment adds its warning line.
     ''' </summary>
