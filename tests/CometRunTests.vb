@@ -41,7 +41,7 @@ Public Class CometRunTests
     Private Shared ReadOnly User As String = Environment.UserName
 
     ''' <summary>
-    ''' A site as 003_CometRun/start.sh lays it out, in a new loader folder: server/Update holds
+    ''' A site as CometRun/start.sh lays it out, in a new loader folder: server/Update holds
     ''' Comet16.accde (text "frontend v1") and CurrentVersion.ini, CometINI.MDB is beside the loader,
     ''' the shipped CometRun.ini gets CometPath= the server folder and psSettings ("Name=Value"), the
     ''' Access stand-in in access/ is registered in registry/, the Notepad stand-in is in bin/.

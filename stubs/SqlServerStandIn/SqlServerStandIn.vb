@@ -6,7 +6,7 @@
 ''' AUTHENTICATE is accepted unchecked), SQL batches and RPC sp_executesql. Statements run on SQLite;
 ''' CONVERT(DATETIME, 'text', 102) becomes datetime('text') first. One thread per connection.
 ''' Usage: SqlServerStandIn.exe sqlite-file login password [port]   (port 1433 by default)
-''' A new sqlite-file gets the tables of CometEMail.sql (001_CometEMailClient, copied beside this exe).
+''' A new sqlite-file gets the tables of CometEMail.sql (CometEMailClient, copied beside this exe).
 ''' </summary>
 Public Module modSqlServerStandIn
 
