@@ -375,10 +375,10 @@ Err_Handler:
         End If
 
         ' A Boolean True gives "True" and the integer -1 gives "-1", so both count as yes.
-        Dim sNull As String = pvValue.ToString
+        Dim sValue As String = pvValue.ToString
         ' Option Compare Text makes Select Case case-insensitive, so "yEs" matches. Surrounding
         ' spaces are not trimmed, so " Y" is False.
-        Select Case sNull
+        Select Case sValue
 
             Case "Y", "Yes", "YES", "1", "True", "T", "-1", "TRUE", "true", "yes", "y" : Return True
                 ' case "TRUE" handled  separately because lower case is not an error 08/03/2011
